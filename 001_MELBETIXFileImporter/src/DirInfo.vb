@@ -968,7 +968,7 @@ Partial Public Class DirInfo
         Dim strHandlerFile As String
         Dim xmlnode As Xml.XmlNode
 
-        strHandlerFile = System.AppDomain.CurrentDomain.BaseDirectory & "handlefile.xml"
+        strHandlerFile = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "handlefile.xml")
 
         Try
             xmlh = New Xml.XmlDocument
@@ -1012,7 +1012,7 @@ Partial Public Class DirInfo
         Dim strHandlerFile As String
         Dim xmlnode As Xml.XmlNode
 
-        strHandlerFile = System.AppDomain.CurrentDomain.BaseDirectory & "handlefile.xml"
+        strHandlerFile = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "handlefile.xml")
 
         Try
             xmlh = New Xml.XmlDocument
@@ -1041,7 +1041,7 @@ Partial Public Class DirInfo
         Dim strHandlerFile As String
         Dim strxml As String
 
-        strHandlerFile = System.AppDomain.CurrentDomain.BaseDirectory & "handlefile.xml"
+        strHandlerFile = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "handlefile.xml")
 
         Try
             xmlh = New Xml.XmlDocument
@@ -1078,7 +1078,7 @@ Partial Public Class DirInfo
         Dim sSrc, sDest, sAction As String
         Dim bSuccess As Boolean = False
 
-        strHandlerFile = System.AppDomain.CurrentDomain.BaseDirectory & "handlefile.xml"
+        strHandlerFile = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "handlefile.xml")
 
         Try
             xmlh = New Xml.XmlDocument

@@ -403,11 +403,12 @@ Partial Public Class FileImport
             ' bracketed by matching separators.
             m_objLogger.LogStatus(strLogging.Append("*"c, 50).ToString, False, "", "", "")
             m_objLogger.LogStatus("Starting interval", False, "", "", "")
+            InitProxy()
             '-------------------------
             '1 - get reference to inifile class
             'once per interval in case it has changed
             '-------------------------
-            objIniFile = New IniFile(System.AppDomain.CurrentDomain.BaseDirectory & "MELBETIX_FileImport.ini")
+            objIniFile = New IniFile(IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, "MELBETIX_FileImport.ini"))
             ' The logger takes the ini read for this tick, so a changed ini applies from the next
             ' interval on.
             m_objLogger.objIniFile = objIniFile
@@ -1021,7 +1022,7 @@ Partial Public Class FileImport
                     ObjDirInfo.PWD = objIniFile.MELBETIXPassword
 
                     ' The script name is resolved relative to the service's base directory.
-                    ObjDirInfo.ScriptName = System.AppDomain.CurrentDomain.BaseDirectory & objFolder.ScriptName
+                    ObjDirInfo.ScriptName = IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, objFolder.ScriptName)
                     ObjDirInfo.ScriptFunction = objFolder.ScriptFunction
                     ObjDirInfo.Zip = objFolder.Zip
                     If objFolder.Zip Then

@@ -258,7 +258,7 @@ Partial Public Class Logger
         Dim xmlFileNode As XmlNode
         Try
             Dim strAppPath As String = AppDomain.CurrentDomain.BaseDirectory
-            Dim strFullPath As String = strAppPath & "processed.xml"
+            Dim strFullPath As String = Path.Combine(strAppPath, "processed.xml")
             xmlDoc = New XmlDocument()
             xmlDoc.Load(strFullPath)
             ' The root must be the document's first node, with no XML declaration or comment
@@ -274,7 +274,7 @@ Partial Public Class Logger
             End If
             Return blnResult
         Catch ex As Exception
-            LogError("Error in AlreadyProcessed. ", ex.ToString)
+            LogError(1, "Error in AlreadyProcessed. " & ex.ToString)
         Finally
             xmlDoc = Nothing
             xmlFileNodes = Nothing
@@ -294,7 +294,7 @@ Partial Public Class Logger
         Dim xmlFileNode As XmlNode
         Try
             Dim strAppPath As String = AppDomain.CurrentDomain.BaseDirectory
-            Dim strFullPath As String = strAppPath & "processed.xml"
+            Dim strFullPath As String = Path.Combine(strAppPath, "processed.xml")
             xmlDoc = New XmlDocument()
             xmlDoc.Load(strFullPath)
             ' CDATA keeps characters such as "&" in paths unescaped.
@@ -306,7 +306,7 @@ Partial Public Class Logger
             xmlDoc.LastChild.AppendChild(xmlFileNode)
             xmlDoc.Save(strFullPath)
         Catch ex As Exception
-            LogError("Error in AddFileToXML. ", ex.ToString)
+            LogError(1, "Error in AddFileToXML. " & ex.ToString)
         Finally
             xmlDoc = Nothing
             xmlFileNode = Nothing
