@@ -168,9 +168,9 @@ Partial Public Class FileImport
         dtCurrentTime = DateTime.Now
 
         Try
-            ' The seconds are dropped so that DateDiff in minutes against the whole-minute start
-            ' and end times gives exact counts.
-            dtCurrentTime = dtCurrentTime.AddSeconds((dtCurrentTime.Second * -1))
+            ' The seconds and their fractions are dropped so that DateDiff in minutes against the
+            ' whole-minute start and end times gives exact counts.
+            dtCurrentTime = dtCurrentTime.AddTicks(-(dtCurrentTime.Ticks Mod TimeSpan.TicksPerMinute))
 
             'if End<Start (End is the next day), use the date of tomorrow
             If lngEndHour < lngHour Then
