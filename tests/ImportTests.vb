@@ -143,6 +143,17 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub AMissingProcessedListIsLoggedAndTheFileStillTaken()
+        File.Delete(Path.Combine(AppDir, "processed.xml"))
+        Watched("05_a.pdf")
+
+        Import("General/LocalFiles=1")
+
+        Assert.Contains("Error in AlreadyProcessed. System.IO.FileNotFoundException", ReadLog("FileImport"))
+        Assert.Equal({"doc1.pdf", "doc1.xml"}, Stored)
+    End Sub
+
+    <Fact>
     Public Sub AFailedMoveIsQueuedAndDoneAtALaterInterval()
         Dim strDoneDir As String = Work("done")
         Directory.CreateDirectory(Path.Combine(strDoneDir, "05_a.pdf"))

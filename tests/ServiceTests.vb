@@ -54,17 +54,17 @@ Public Class ServiceTests
     End Sub
 
     <Theory>
-    <InlineData(-60, -120, 15, 15)>
-    <InlineData(60, 120, 15, 61)>
-    <InlineData(-120, -60, 15, 1321)>
-    <InlineData(-120, -60, 0, 1320)>
-    Public Sub SleepDurationOverItsWindows(ByVal intStart As Integer, ByVal intEnd As Integer, ByVal intInterval As Integer, ByVal intMinutes As Integer)
+    <InlineData(-60, -120, 15, 15, True)>
+    <InlineData(60, 120, 15, 61, False)>
+    <InlineData(-120, -60, 15, 1321, False)>
+    <InlineData(-60, -120, 0, 1380, True)>
+    Public Sub SleepDurationOverItsWindows(ByVal intStart As Integer, ByVal intEnd As Integer, ByVal intInterval As Integer, ByVal intMinutes As Integer, ByVal blnInside As Boolean)
         If DateTime.Now.Second > 55 Then Threading.Thread.Sleep(6000)
         WriteIni(Work("watched"), "General/Start=" & Clock(intStart), "General/End=" & Clock(intEnd), "General/Interval=" & intInterval)
         Dim objIni As New MELBETIXFileImporter.IniFile(IniPath)
 
         Assert.Equal(CLng(intMinutes) * 60000, CallPrivate(m_objService, "SleepDuration", objIni))
-        Assert.Equal(intMinutes = 15, CallPrivate(m_objService, "IsInInterval", objIni))
+        Assert.Equal(blnInside, CallPrivate(m_objService, "IsInInterval", objIni))
     End Sub
 
     <Fact>
