@@ -56,7 +56,7 @@ Public Module Helpers
             "General/Folders=" & IIf(strFolder Is Nothing, "0", "1"), "General/TotalExcludeFolders=0",
             "General/url=" & BaseUrl & "/insertdoc.asp", "General/LookupURL=" & BaseUrl & "/getLookupValuesXml.asp",
             "General/TestURL=" & BaseUrl & "/status.html", "General/MELBETIXUid=user1",
-            "General/MELBETIXPwd=" & EncryptMachine("secret"), "General/Start=0000", "General/End=2400", "General/Interval=15",
+            "General/MELBETIXPwd=" & EncryptMachine("secret"), "General/Start=" & Clock(-60), "General/End=" & Clock(-120), "General/Interval=15",
             "E-mail/Level=0", "E-mail/customer_address=customer@example.com", "E-mail/seltevio_support=support@example.com",
             "E-mail/url=" & BaseUrl & "/MELBETIXEmail.asp", "Sync/url=" & BaseUrl & "/sync_urls.asp",
             "Folder1/Folder=" & strFolder, "Folder1/CheckSubFolder=False", "Folder1/MELBETIXDrawerID=D7",
@@ -77,6 +77,14 @@ Public Module Helpers
         Next
         File.WriteAllText(IniPath, sbIni.ToString)
     End Sub
+
+    ''' <summary>
+    ''' HHMM of now moved by the minutes given, the form the INI keeps its times in. The
+    ''' default window, from an hour ago to two hours ago the next day, holds now at any hour.
+    ''' </summary>
+    Public Function Clock(ByVal intMinutes As Integer) As String
+        Return DateTime.Now.AddMinutes(intMinutes).ToString("HHmm")
+    End Function
 
     Public Function ReadLog(ByVal strPrefix As String) As String
         Dim strLog As String = Path.Combine(AppDir, "Log", strPrefix & " " & DateTime.Now.Year & "-" & DateTime.Now.Month & ".log")

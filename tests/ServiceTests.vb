@@ -28,13 +28,6 @@ Public Class ServiceTests
         Member(m_objService, "tmrFileImport").Enabled = False
     End Sub
 
-    ''' <summary>
-    ''' HHMM of now moved by the minutes given, the form the INI keeps its times in.
-    ''' </summary>
-    Private Function Clock(ByVal intMinutes As Integer) As String
-        Return DateTime.Now.AddMinutes(intMinutes).ToString("HHmm")
-    End Function
-
     <Fact>
     Public Sub StartRunsIntervalsThatSyncAndSleepAndStopEndsThem()
         WriteIni(Work("watched"), "General/url=" & BaseUrl & "/stale.asp")
