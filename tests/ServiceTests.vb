@@ -106,6 +106,16 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub AFolderThatCannotBeReadIsLoggedAndMailed()
+        WriteIni("/proc/melbetix")
+
+        RunInterval()
+
+        Assert.Contains("Communication Error - There was an error accessing the files in the specified network directory.", ReadLog("FileImport"))
+        Assert.Contains("There was an error accessing the files", Assert.Single(Mails))
+    End Sub
+
+    <Fact>
     Public Sub ErrorsAreMailedWithTheDecryptedAccountAndStatusOnlyAtLevelOne()
         WriteIni(Work("watched"), "E-mail/Level=0")
         Dim objLogger As New MELBETIXFileImporter.Logger

@@ -87,6 +87,20 @@ Public Class ToolTests
     End Sub
 
     <Fact>
+    Public Sub DeleteAfterAHeaderSortTakesTheHighlightedRow()
+        WriteIni(m_strFolder, "General/Folders=2", "Folder2/MELBETIXDrawerID=D8")
+        Dim objForm As MeldaRen.Manage = OpenTool()
+        Member(objForm, "tbcManageINI").SelectedIndex = 1
+        CType(Member(objForm, "dtgFolders").DataSource, DataTable).DefaultView.Sort = "DrawerID DESC"
+
+        Member(objForm, "dtgFolders").CurrentRowIndex = 0
+        Assert.Equal({"Do you want to delete folder 2 with Drawer ID: D8?"}, AnswerDialogs(Sub() Click(objForm, "btnDeleteFld_Click"), DialogResult.Yes))
+        Assert.Equal("D7", Rows(objForm)(0)("DrawerID"))
+        Assert.Equal(1, Rows(objForm).Count)
+        objForm.Close()
+    End Sub
+
+    <Fact>
     Public Sub FolderTabIsCheckedBeforeARowIsAdded()
         WriteIni(m_strFolder)
         Dim objForm As MeldaRen.Manage = OpenTool()
@@ -148,6 +162,9 @@ Public Class ToolTests
         Dim objForm As MeldaRen.Manage = OpenTool()
         Dim strWritten As String = File.ReadAllText(IniPath)
 
+        SetText(objForm, "txtInterval", "abc")
+        Assert.Equal({"Interval time should be between 1-1440"}, AnswerDialogs(Sub() Click(objForm, "btnApply_Click")))
+        SetText(objForm, "txtInterval", "15")
         SetText(objForm, "txtStart", "1000")
         SetText(objForm, "txtEnd", "0900")
         Assert.Equal({"Start time should be less than end time."}, AnswerDialogs(Sub() Click(objForm, "btnApply_Click")))

@@ -412,6 +412,7 @@ Partial Public Class FileImport
             ' The logger takes the ini read for this tick, so a changed ini applies from the next
             ' interval on.
             m_objLogger.objIniFile = objIniFile
+            m_objErrorHandler.objIniFile = objIniFile
             If Not objIniFile.IsValid Then
                 Throw New Exception(objIniFile.ValidationError)
             End If

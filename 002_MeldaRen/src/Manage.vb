@@ -421,7 +421,7 @@ Public Class Manage
 
     ''' <summary>
     ''' Copies the current grid row into the edit fields and remembers its index for Update. With an
-    ''' empty grid the row index is -1, and Rows(-1) raises the IndexOutOfRangeException handled
+    ''' empty grid the row index is -1, and DefaultView(-1) raises the IndexOutOfRangeException handled
     ''' below.
     ''' </summary>
     Private Sub dtgFolders_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles dtgFolders.DoubleClick
@@ -431,7 +431,7 @@ Public Class Manage
         'vs5.0  07/23/2013
         Try
             dtFolder = dtgFolders.DataSource
-            drFolder = dtFolder.Rows(dtgFolders.CurrentRowIndex)
+            drFolder = dtFolder.DefaultView(dtgFolders.CurrentRowIndex).Row
             With drFolder
                 txtFolder.Text = .Item("Folder")
                 'vs5.1 09/17/2013
@@ -470,7 +470,7 @@ Public Class Manage
                 txtErrMoveFld.Text = .Item("ErrorMoveDir")
 
                 ' Set last, so a failure part way through leaves the previous selection in place.
-                m_intSelected = dtgFolders.CurrentRowIndex
+                m_intSelected = dtFolder.Rows.IndexOf(drFolder)
 
             End With
 
@@ -745,11 +745,11 @@ Public Class Manage
             End If
 
             dtFolder = dtgFolders.DataSource
-            drFolder = dtFolder.Rows(dtgFolders.CurrentRowIndex)
+            drFolder = dtFolder.DefaultView(dtgFolders.CurrentRowIndex).Row
 
             ' The number shown is the 1-based position, the same N the row would be saved under as
             ' [FolderN].
-            strMessage = String.Format("Do you want to delete folder {0} with Drawer ID: {1}?", dtgFolders.CurrentRowIndex + 1, drFolder.Item("DrawerID"))
+            strMessage = String.Format("Do you want to delete folder {0} with Drawer ID: {1}?", dtFolder.Rows.IndexOf(drFolder) + 1, drFolder.Item("DrawerID"))
 
             If MsgBox(strMessage, MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Me.Text) = MsgBoxResult.No Then
 
@@ -1015,7 +1015,7 @@ Public Class Manage
                 txtEnd.Focus()
                 Exit Function
             ElseIf Not IsNumeric(txtInterval.Text) Then
-                MsgBox("End time should be between 1-1440", MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, Me.Text)
+                MsgBox("Interval time should be between 1-1440", MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, Me.Text)
                 tbcManageINI.SelectedTab = tapGeneral
                 txtInterval.Focus()
                 Exit Function
