@@ -51,6 +51,7 @@ Public Class ServiceTests
     <InlineData(60, 120, 15, 61, False)>
     <InlineData(-120, -60, 15, 1321, False)>
     <InlineData(-60, -120, 0, 1380, True)>
+    <InlineData(60, 120, 0, 60, False)>
     Public Sub SleepDurationOverItsWindows(ByVal intStart As Integer, ByVal intEnd As Integer, ByVal intInterval As Integer, ByVal intMinutes As Integer, ByVal blnInside As Boolean)
         If DateTime.Now.Second > 55 Then Threading.Thread.Sleep(6000)
         WriteIni(Work("watched"), "General/Start=" & Clock(intStart), "General/End=" & Clock(intEnd), "General/Interval=" & intInterval)
@@ -75,9 +76,10 @@ Public Class ServiceTests
     Public Sub NoFoldersIsLoggedTheSameWay()
         WriteIni(Nothing)
 
-        Record.Exception(Sub() RunInterval())
+        RunInterval()
 
         Assert.Contains("(100) System.Exception: System.Exception: Error reading INI file." & vbCrLf & "Folders cannot be 0.", ReadLog("FileImport"))
+        Assert.Equal(30000, Member(m_objService, "tmrFileImport").Interval)
     End Sub
 
     <Fact>

@@ -87,13 +87,15 @@ Public Class ToolTests
     End Sub
 
     <Fact>
-    Public Sub DeleteAfterAHeaderSortTakesTheHighlightedRow()
-        WriteIni(m_strFolder, "General/Folders=2", "Folder2/MELBETIXDrawerID=D8")
+    Public Sub DoubleClickAndDeleteAfterAHeaderSortTakeTheHighlightedRow()
+        WriteIni(m_strFolder, "General/Folders=2", "Folder2/MELBETIXDrawerID=D8", "Folder2/CheckSubFolder=False", "Folder2/Zip=False")
         Dim objForm As MeldaRen.Manage = OpenTool()
         Member(objForm, "tbcManageINI").SelectedIndex = 1
         CType(Member(objForm, "dtgFolders").DataSource, DataTable).DefaultView.Sort = "DrawerID DESC"
 
         Member(objForm, "dtgFolders").CurrentRowIndex = 0
+        Click(objForm, "dtgFolders_DoubleClick")
+        Assert.Equal("D8", Member(objForm, "txtDrawerID").Text)
         Assert.Equal({"Do you want to delete folder 2 with Drawer ID: D8?"}, AnswerDialogs(Sub() Click(objForm, "btnDeleteFld_Click"), DialogResult.Yes))
         Assert.Equal("D7", Rows(objForm)(0)("DrawerID"))
         Assert.Equal(1, Rows(objForm).Count)

@@ -156,18 +156,18 @@ Partial Public Class FileImport
         Dim lngEndMin As Short
         Dim lngWaitInterval As Long
 
-        ' StartTime and EndTime are read as HHMM. The first two characters are the hour and the
-        ' last two the minute, so "0830" becomes 8 and 30. A non-numeric value throws here,
-        ' outside the Try, and the exception reaches the caller.
-        lngHour = Convert.ToInt16(Left(objIniFile.StartTime, 2))
-        lngMin = Convert.ToInt16(Right(objIniFile.StartTime, 2))
-        lngEndHour = Convert.ToInt16(Left(objIniFile.EndTime, 2))
-        lngEndMin = Convert.ToInt16(Right(objIniFile.EndTime, 2))
-        dtStartTime = DateTime.Today.AddHours(lngHour).AddMinutes(lngMin)
-        dtEndTime = DateTime.Today.AddHours(lngEndHour).AddMinutes(lngEndMin)
-        dtCurrentTime = DateTime.Now
-
         Try
+            ' StartTime and EndTime are read as HHMM. The first two characters are the hour and
+            ' the last two the minute, so "0830" becomes 8 and 30. A non-numeric value, or an ini
+            ' that could not be read, goes to the Catch below.
+            lngHour = Convert.ToInt16(Left(objIniFile.StartTime, 2))
+            lngMin = Convert.ToInt16(Right(objIniFile.StartTime, 2))
+            lngEndHour = Convert.ToInt16(Left(objIniFile.EndTime, 2))
+            lngEndMin = Convert.ToInt16(Right(objIniFile.EndTime, 2))
+            dtStartTime = DateTime.Today.AddHours(lngHour).AddMinutes(lngMin)
+            dtEndTime = DateTime.Today.AddHours(lngEndHour).AddMinutes(lngEndMin)
+            dtCurrentTime = DateTime.Now
+
             ' The seconds and their fractions are dropped so that DateDiff in minutes against the
             ' whole-minute start and end times gives exact counts.
             dtCurrentTime = dtCurrentTime.AddTicks(-(dtCurrentTime.Ticks Mod TimeSpan.TicksPerMinute))
@@ -197,8 +197,9 @@ Partial Public Class FileImport
 
             'compute next interval
             If objIniFile.Interval = 0 Then
-                'sleep till tomorrow
-                lngWaitInterval = DateDiff(DateInterval.Minute, dtCurrentTime, dtStartTime.AddDays(1))
+                'sleep till the start time, today's when it is still to come, else tomorrow's
+                If DateTime.Compare(dtCurrentTime, dtStartTime) >= 0 Then dtStartTime = dtStartTime.AddDays(1)
+                lngWaitInterval = DateDiff(DateInterval.Minute, dtCurrentTime, dtStartTime)
             Else
                 dtCurrentTime = dtCurrentTime.AddMinutes(objIniFile.Interval)
                 ' Each branch ends at a time inside the window, measured from now + Interval. The
@@ -422,15 +423,15 @@ Partial Public Class FileImport
             '-------------------------
             If m_dtTodayDate = #12:00:00 AM# Then 'first time running - set to today
                 ' A Date field starts at its default value, which equals #12:00:00 AM#, so the
-                ' first tick stores now and syncs. Later ticks sync again only when DateDiff
-                ' counts more than one calendar-date boundary. A sync on Monday is next repeated
-                ' on the first tick on Wednesday.
+                ' first tick stores now and syncs. Later ticks sync again once DateDiff counts a
+                ' calendar-date boundary: a sync on Monday is next repeated on the first tick on
+                ' Tuesday.
                 m_dtTodayDate = Now
                 'sync ini
                 SyncURL(objIniFile)
             Else
                 'Is it the first time running for a new day? If yes then Sync the URIs with the webserver
-                If DateDiff(DateInterval.Day, m_dtTodayDate, Now) > 1 Then
+                If DateDiff(DateInterval.Day, m_dtTodayDate, Now) >= 1 Then
                     'set today date
                     m_dtTodayDate = Now
                     'sync ini
@@ -1040,6 +1041,9 @@ Partial Public Class FileImport
                         ObjDirInfo.UnMapDrive(objFolder.MapDrive)
                     End If
                 Catch ex As Exception
+                    If objFolder.MapDrive.Length Then
+                        ObjDirInfo.UnMapDrive(objFolder.MapDrive)
+                    End If
                     ' some functionality here to handle bad network connections to folder
                     If InStr(ex.ToString, "[Parsing Folder]", CompareMethod.Text) > 0 Then
                         'bad network connection error (most cases, access denied error)
@@ -1258,6 +1262,10 @@ Partial Public Class FileImport
             Dim strMessage As String = "Error sending HTTP Request, " & ex.Message
             Throw New Exception(strMessage)
         Finally
+            ' After a failure the reader, and a request stream not fully written, are still
+            ' open. Closing that stream throws, so the request is aborted instead.
+            If Not objReader Is Nothing Then objReader.Close()
+            If Not objStream Is Nothing Then objWebRequest.Abort()
             objWebRequest = Nothing
             objStream = Nothing
             objResponse = Nothing

@@ -55,7 +55,7 @@ Partial Public Class Logger
 
             ' Insert into Event Log
             objLog.Source = String.Copy(strSource)
-            EventLog.WriteEntry(strLogSource, System.DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
+            EventLog.WriteEntry(strSource, System.DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
             objLog.Close()
             LogEvent = True
         Catch ex As Exception
@@ -305,6 +305,7 @@ Partial Public Class Logger
             ' AlreadyProcessed.
             xmlDoc.LastChild.AppendChild(xmlFileNode)
             xmlDoc.Save(strFullPath)
+            Return True
         Catch ex As Exception
             LogError(1, "Error in AddFileToXML. " & ex.ToString)
         Finally

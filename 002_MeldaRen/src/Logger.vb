@@ -43,7 +43,7 @@ Public Class Logger
             End If
 
             objEventLog.Source = String.Copy(strSource)
-            System.Diagnostics.EventLog.WriteEntry(strLogName, System.DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
+            System.Diagnostics.EventLog.WriteEntry(strSource, System.DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
             objEventLog.Close()
             Return True
         Catch ex As Exception
@@ -151,6 +151,7 @@ Public Class Logger
 
                 Finally
                     objFile = Nothing
+                    If Not swLog Is Nothing Then swLog.Close()
                     swLog = Nothing
                 End Try
 
@@ -250,8 +251,11 @@ Public Class Logger
             eMail = True
 
         Catch ex As Exception
+            ' A request stream that a failed write left open throws on Close; Abort releases it.
+            If Not webRequest Is Nothing Then webRequest.Abort()
             Throw ex
         Finally
+            If Not webResponse Is Nothing Then webResponse.Close()
             requestStream = Nothing
             postData = Nothing
             webRequest = Nothing
