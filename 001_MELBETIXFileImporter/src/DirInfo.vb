@@ -450,7 +450,7 @@ Partial Public Class DirInfo
     ''' Runs one file through the script, the upload and the done or error action.
     ''' </summary>
     Private Sub ProcessFile(ByVal strFile As String)
-        Dim m_objXML As Object
+        Dim objXML As Object
         Dim objScriptControl As MSScriptControl.ScriptControl
         Dim strScriptFunction As String
         Dim strFileName As String = String.Empty
@@ -540,19 +540,19 @@ Partial Public Class DirInfo
                 m_strFileName = strFile
                 ' BuildXML sets blnHandleError when it has already applied the error action, so
                 ' the Catch below does not apply it a second time.
-                m_objXML = BuildXML(strXMLIndex, strFile, blnHandleError)
+                objXML = BuildXML(strXMLIndex, strFile, blnHandleError)
 
                 m_strProcessingFile = strFile
 
                 ' A validation failure applies the error action with code 002 but raises nothing,
                 ' so the Catch block does not run.
-                If Not ValidateVBSXML(m_objXML) Then
+                If Not ValidateVBSXML(objXML) Then
 
                     HandleVBSError(strFile, strFileName, "002")
                     strError = String.Format("Error in validating XML")
                     m_objErrorHandler.LogError(1, strError)
 
-                ElseIf Not PostXML(m_objXML, strFile) Then
+                ElseIf Not PostXML(objXML, strFile) Then
 
                     HandleVBSError(strFile, strFileName, "003")
                     blnHandleError = True
@@ -612,7 +612,7 @@ Partial Public Class DirInfo
         Finally
 
             'clean up below
-            m_objXML = Nothing
+            objXML = Nothing
 
             objScriptControl = Nothing
 
@@ -872,77 +872,77 @@ Partial Public Class DirInfo
     ''' declaration or a comment.
     ''' </summary>
     Private Function BuildXML(ByVal strIndexXML As String, ByVal strFile As String, ByRef blnHandleError As Boolean) As Object
-        Dim m_objXML As Object
-        Dim m_objNode As Object
-        Dim m_objDoc As Object
-        Dim m_objAttr As Object
+        Dim objXML As Object
+        Dim objNode As Object
+        Dim objDoc As Object
+        Dim objAttr As Object
         Dim intReturnCode As Integer
-        Dim m_strReturnMsg As String
-        Dim strFileName As String
+        Dim strReturnMsg As String
+        Dim strFileType As String
         Dim strIndexString As String
         Dim strEmptyXML As String
-        Dim strHandleError As String
+        Dim strFileName As String
 
         Try
 
             m_objErrorHandler.LogStatus("BuildXML: Start ", False)
 
-            m_objDoc = CreateObject("MSXML2.DOMDocument.6.0")
+            objDoc = CreateObject("MSXML2.DOMDocument.6.0")
 
-            m_objDoc.LoadXml(strIndexXML)
+            objDoc.LoadXml(strIndexXML)
 
-            intReturnCode = CInt(m_objDoc.FirstChild.SelectSingleNode("retcode").Text)
-            m_strReturnMsg = m_objDoc.FirstChild.SelectSingleNode("retmsg").Text
+            intReturnCode = CInt(objDoc.FirstChild.SelectSingleNode("retcode").Text)
+            strReturnMsg = objDoc.FirstChild.SelectSingleNode("retmsg").Text
 
             If intReturnCode = 0 Then
-                strIndexXML = m_objDoc.FirstChild.SelectSingleNode("index").Xml
+                strIndexXML = objDoc.FirstChild.SelectSingleNode("index").Xml
             Else
 
-                strHandleError = strFile.Split("\") _
+                strFileName = strFile.Split("\") _
                                 (strFile.Split("\").GetUpperBound(0))
                 ' A nonzero retcode is passed on as the error code for the error action, and
                 ' blnHandleError tells ProcessFile that this has been done.
-                HandleVBSError(strFile, strHandleError, intReturnCode.ToString)
+                HandleVBSError(strFile, strFileName, intReturnCode.ToString)
                 blnHandleError = True
                 ' ProcessFile matches this text to choose the message shown to the user.
-                Throw New Exception("Script Error: " + m_strReturnMsg)
+                Throw New Exception("Script Error: " + strReturnMsg)
 
             End If
             Try
-                m_objXML = CreateObject("MSXML2.DOMDocument.6.0")
+                objXML = CreateObject("MSXML2.DOMDocument.6.0")
                 ' The file type is the text after the last dot: C:\in\05_a.pdf gives "pdf". A name
                 ' with no dot yields the whole path.
-                strFileName = strFile.Substring(strFile.LastIndexOf(".") + 1)
+                strFileType = strFile.Substring(strFile.LastIndexOf(".") + 1)
                 ' The index node's outer XML keeps its own <index> element inside <indexes>.
                 strIndexXML = "<indexes>" & strIndexXML & "</indexes>"
 
                 strEmptyXML = BuildBlankXML()
                 strEmptyXML = strEmptyXML.Replace("<indexes/>", strIndexXML)
 
-                m_objXML.LoadXml(strEmptyXML)
-                m_objNode = m_objXML.SelectSingleNode("/docs/uid")
-                m_objNode.Text = m_strUID
+                objXML.LoadXml(strEmptyXML)
+                objNode = objXML.SelectSingleNode("/docs/uid")
+                objNode.Text = m_strUID
 
 
-                m_objNode = m_objXML.SelectSingleNode("/docs/pwd")
-                m_objNode.Text = m_strPWD
+                objNode = objXML.SelectSingleNode("/docs/pwd")
+                objNode.Text = m_strPWD
 
-                m_objNode = m_objXML.SelectSingleNode("/docs/doc")
-                m_objNode.SetAttribute("cabinet_id", m_strCabinetID)
-                m_objNode.SetAttribute("drawer_id", m_strDrawerID)
+                objNode = objXML.SelectSingleNode("/docs/doc")
+                objNode.SetAttribute("cabinet_id", m_strCabinetID)
+                objNode.SetAttribute("drawer_id", m_strDrawerID)
 
-                m_objNode = m_objXML.SelectSingleNode("//files/file")
-                m_objNode.setAttribute("type", strFileName)
+                objNode = objXML.SelectSingleNode("//files/file")
+                objNode.setAttribute("type", strFileType)
 
                 If m_bZip Then
-                    m_objNode.setAttribute("zipped", 1)
+                    objNode.setAttribute("zipped", 1)
                 End If
 
-                m_objNode.Text = EncodeFile()
+                objNode.Text = EncodeFile()
 
-                ' The DOM object is returned. Clearing m_objXML in Finally only drops the local
+                ' The DOM object is returned. Clearing objXML in Finally only drops the local
                 ' reference.
-                BuildXML = m_objXML
+                BuildXML = objXML
             Catch ex As Exception
                 Throw
             End Try
@@ -950,9 +950,9 @@ Partial Public Class DirInfo
         Catch ex As Exception
             Throw
         Finally
-            m_objDoc = Nothing
-            m_objNode = Nothing
-            m_objXML = Nothing
+            objDoc = Nothing
+            objNode = Nothing
+            objXML = Nothing
             System.GC.Collect()
         End Try
 
@@ -1280,11 +1280,11 @@ Partial Public Class DirInfo
     ''' <summary>
     ''' Returns True when the DOM holds any node. An empty or unloaded document fails.
     ''' </summary>
-    Private Function ValidateVBSXML(ByRef m_objXML As Object) As Boolean
+    Private Function ValidateVBSXML(ByRef objXML As Object) As Boolean
 
         Try
 
-            ValidateVBSXML = m_objXML.HasChildNodes
+            ValidateVBSXML = objXML.HasChildNodes
 
         Catch ex As Exception
             Throw
@@ -1299,7 +1299,7 @@ Partial Public Class DirInfo
     ''' Returns whether the response reports success. Exceptions are logged and rethrown to
     ''' ProcessFile.
     ''' </summary>
-    Private Function PostXML(ByRef m_objXML As Object, ByVal strFile As String) As Boolean
+    Private Function PostXML(ByRef objXML As Object, ByVal strFile As String) As Boolean
         Dim objXMLHTTP As Object
         Dim strURL, strXMap As String
         Dim strResult As String
@@ -1318,7 +1318,7 @@ Partial Public Class DirInfo
 
             objXMLHTTP.open("POST", strURL, False)
 
-            objXMLHTTP.send(m_objXML.xml.ToString)
+            objXMLHTTP.send(objXML.xml.ToString)
 
             strResult = objXMLHTTP.responseText
             m_objErrorHandler.LogStatus(strResult, False)

@@ -839,7 +839,7 @@ Partial Public Class FileImport
         Dim strConfigFile As String = System.AppDomain.CurrentDomain.BaseDirectory
 
         Try
-            Dim strNextRunTime As Long
+            Dim lngNextRunTime As Long
             Dim objInifile As IniFile
             Dim lngInterval As Long
             Dim lngHours As Long
@@ -853,7 +853,7 @@ Partial Public Class FileImport
             lngStartHr = Convert.ToInt64(objInifile.GetString("General", "Start", "0"))
 
             If lngInterval = 0 Then
-                strNextRunTime = lngStartHr
+                lngNextRunTime = lngStartHr
             Else
                 If (lngInterval >= 60) Then
                     ' Whole hours are scaled into the HHMM hundreds. An Interval of 120 gives 200.
@@ -868,11 +868,11 @@ Partial Public Class FileImport
                 objInifile = Nothing
                 ' The result is an HHMM number. A last run at 0900 with Interval 30 gives 930, and
                 ' with Interval 120 gives 1100.
-                strNextRunTime = m_lngLastRunTime + lngHours + lngMin
+                lngNextRunTime = m_lngLastRunTime + lngHours + lngMin
 
             End If
 
-            Return strNextRunTime
+            Return lngNextRunTime
 
         Catch ex As Exception
 

@@ -146,9 +146,9 @@ Partial Public Class Logger
         Dim httpRequest As HttpWebRequest
         Dim httpResponse As HttpWebResponse
         Dim intEmailLevel As Short
-        Dim strSupportAddress As String
+        Dim strEmailURL As String
         Dim strCustomerAddress As String
-        Dim strBody As String
+        Dim strSupportAddress As String
         Dim strSubject As String = String.Empty
         Dim strResult As String = String.Empty
         Dim strXML As String
@@ -173,10 +173,9 @@ Partial Public Class Logger
                 Return True
             End If
 
-            strSupportAddress = objEmailIni.GetString("E-mail", "url", "")
+            strEmailURL = objEmailIni.GetString("E-mail", "url", "")
             strCustomerAddress = objEmailIni.GetString("E-mail", "customer_address", "")
-            ' This value is passed as the CC address, not as the message body.
-            strBody = objEmailIni.GetString("E-mail", "seltevio_support", "")
+            strSupportAddress = objEmailIni.GetString("E-mail", "seltevio_support", "")
             Dim strEmail_UID As String = objEmailIni.GetString("E-mail", "uid", "")
             If strEmail_UID.Length > 0 Then
                 strEmail_UID = encrypt.Decrypt_DPAPI(strEmail_UID)
@@ -203,7 +202,7 @@ Partial Public Class Logger
                     strSubject = "MELBETIX File Import: - {Unknown}"
             End Select
 
-            strXML = BuildEMailXML(strCustomerAddress, strBody, strSubject, strMessage, strMELBETIXUid, strMELBETIXPwd)
+            strXML = BuildEMailXML(strCustomerAddress, strSupportAddress, strSubject, strMessage, strMELBETIXUid, strMELBETIXPwd)
             ' The endpoint comes from m_objIniFile, not from the ini file loaded above.
             strResult = FileImport.SendHTTPRequest(m_objIniFile.EmailUrl, strXML, Nothing)
             If strResult.Trim.Length > 0 Then

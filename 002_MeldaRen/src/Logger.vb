@@ -196,8 +196,8 @@ Public Class Logger
             End If
 
             Dim strUrl As String = objIniFile.GetString("E-mail", "url", "")
-            Dim strstrCustomerAddress As String = objIniFile.GetString("E-mail", "customer_address", "")
-            Dim strstrSeltevioSupport As String = objIniFile.GetString("E-mail", "seltevio_support", "")
+            Dim strCustomerAddress As String = objIniFile.GetString("E-mail", "customer_address", "")
+            Dim strSeltevioSupport As String = objIniFile.GetString("E-mail", "seltevio_support", "")
             Dim strID As String = objIniFile.GetString("General", "uid", "")
             Dim strPwd As String = objIniFile.GetString("General", "pwd", "")
             Dim strDomain As String = objIniFile.GetString("General", "domain", "")
@@ -211,7 +211,7 @@ Public Class Logger
                     strSubject = "MELBETIX Client List Sync: - {Unknown}"
             End Select
 
-            strXMLEmail = BuildEMailXML(strstrCustomerAddress, strstrSeltevioSupport, strSubject, strMessage)
+            strXMLEmail = BuildEMailXML(strCustomerAddress, strSeltevioSupport, strSubject, strMessage)
 
             ' ContentLength must match this byte count, not the string length. ASCII encoding
             ' turns any non-ASCII character into "?".
