@@ -957,7 +957,7 @@ Partial Public Class FileImport
 
         Dim ObjDirInfo As DirInfo
         Dim objExcludeFolder As MELBETIXExcludeFolder
-        Dim colExecFolders As Collection
+        Dim colExcludeFolders As Collection
         Dim objFolder As MELBETIXFolder
         Dim colFolders As Collection
         Dim strLogText As String = String.Empty
@@ -970,8 +970,8 @@ Partial Public Class FileImport
             ' The exclude list is upper-cased and ';'-terminated, e.g. "C:\A;C:\B;". Every folder
             ' receives the same list.
             If objIniFile.ExcludeFolderCount > 0 Then
-                colExecFolders = objIniFile.ExecFolders
-                For Each objExcludeFolder In colExecFolders
+                colExcludeFolders = objIniFile.ExcludeFolders
+                For Each objExcludeFolder In colExcludeFolders
                     strExcludedFolder = objExcludeFolder.Folder.ToUpper
                     strExcludeFolders = strExcludeFolders & strExcludedFolder & ";"
                 Next
@@ -1077,7 +1077,7 @@ Partial Public Class FileImport
             ObjDirInfo = Nothing
             colFolders = Nothing
             objFolder = Nothing
-            colExecFolders = Nothing
+            colExcludeFolders = Nothing
             objExcludeFolder = Nothing
         End Try
 

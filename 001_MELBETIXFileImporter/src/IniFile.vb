@@ -191,7 +191,7 @@ Public Class IniFile
 			m_strDBQuery = GetString("Database", "DBQuery", "")
 
 			' Created only after the general settings pass, so after an earlier failure Folders
-			' and ExecFolders return Nothing.
+			' and ExcludeFolders return Nothing.
 			m_colFolders = New Collection
 			m_colExcFolders = New Collection
 			
@@ -416,9 +416,9 @@ Public Class IniFile
 	''' <summary>
 	''' Holds the exclude folders, keyed "Folder1" to "FolderN", each ending in a backslash.
 	''' </summary>
-	Public ReadOnly Property ExecFolders() As Collection
+	Public ReadOnly Property ExcludeFolders() As Collection
 		Get
-			ExecFolders = m_colExcFolders
+			ExcludeFolders = m_colExcFolders
 		End Get
 	End Property
 	
