@@ -30,11 +30,11 @@ Public Class Manage
     ''' These URLs have no control on the form. They are kept here so UpdateINI writes back what was
     ''' read, or the built-in default.
     ''' </summary>
-    Private txtURL As String = ""
-    Private txtLookupURL As String = ""
-    Private txtTestURL As String = ""
-    Private txtEmailURL As String = ""
-    Private txtSyncURL As String = ""
+    Private m_strURL As String = ""
+    Private m_strLookupURL As String = ""
+    Private m_strTestURL As String = ""
+    Private m_strEmailURL As String = ""
+    Private m_strSyncURL As String = ""
 
     <System.STAThread()> _
     Public Shared Sub Main()
@@ -76,30 +76,30 @@ Public Class Manage
 
             'MELBETIX related 
 
-            txtURL = objIniFile.GetString("General", "url", "")
+            m_strURL = objIniFile.GetString("General", "url", "")
 
             ' A blank or whitespace-only value falls back to the built-in default. The next save
             ' then writes that default into the file explicitly.
-            If txtURL.Trim.Length = 0 Then
-                txtURL = "https://member2.docvault.example/enterdocs/insertdoc.asp"
+            If m_strURL.Trim.Length = 0 Then
+                m_strURL = "https://member2.docvault.example/enterdocs/insertdoc.asp"
             End If
 
-            txtLookupURL = objIniFile.GetString("General", "LookupURL", "")
+            m_strLookupURL = objIniFile.GetString("General", "LookupURL", "")
 
-            If txtLookupURL.Trim.Length = 0 Then
-                txtLookupURL = "https://member2.docvault.example/getLookupValuesXml.asp"
+            If m_strLookupURL.Trim.Length = 0 Then
+                m_strLookupURL = "https://member2.docvault.example/getLookupValuesXml.asp"
             End If
 
-            txtTestURL = objIniFile.GetString("General", "TestURL", "")
+            m_strTestURL = objIniFile.GetString("General", "TestURL", "")
 
-            If txtTestURL.Trim.Length = 0 Then
-                txtTestURL = "https://member2.docvault.example/status.html"
+            If m_strTestURL.Trim.Length = 0 Then
+                m_strTestURL = "https://member2.docvault.example/status.html"
             End If
 
-            txtSyncURL = objIniFile.GetString("Sync", "url", "")
+            m_strSyncURL = objIniFile.GetString("Sync", "url", "")
 
-            If txtSyncURL.Trim.Length = 0 Then
-                txtSyncURL = "https://member.docvault.example/sync_urls.asp"
+            If m_strSyncURL.Trim.Length = 0 Then
+                m_strSyncURL = "https://member.docvault.example/sync_urls.asp"
             End If
 
             txtGFRUID.Text = objIniFile.GetString("General", "MELBETIXUid", "")
@@ -117,9 +117,9 @@ Public Class Manage
             ' Unlike the General URLs, only an empty string falls back here; a value of spaces is
             ' kept.
             If objIniFile.GetString("E-mail", "url", "").Length > 0 Then
-                txtEmailURL = objIniFile.GetString("E-mail", "url", "")
+                m_strEmailURL = objIniFile.GetString("E-mail", "url", "")
             Else
-                txtEmailURL = "https://member2.docvault.example/MELBETIXEmail.asp"
+                m_strEmailURL = "https://member2.docvault.example/MELBETIXEmail.asp"
             End If
 
 
@@ -843,9 +843,9 @@ Public Class Manage
             sbIniText.AppendFormat("[General]{0}", vbNewLine)
             sbIniText.AppendFormat("Folders={0}{1}", dtFolder.Rows.Count, vbNewLine)
             sbIniText.AppendFormat("TotalExcludeFolders={0}{1}", lstExcludeFlds.Items.Count, vbNewLine)
-            sbIniText.AppendFormat("url={0}{1}", Me.txtURL, vbNewLine)
-            sbIniText.AppendFormat("LookupURL={0}{1}", Me.txtLookupURL, vbNewLine)
-            sbIniText.AppendFormat("TestURL={0}{1}", Me.txtTestURL, vbNewLine)
+            sbIniText.AppendFormat("url={0}{1}", Me.m_strURL, vbNewLine)
+            sbIniText.AppendFormat("LookupURL={0}{1}", Me.m_strLookupURL, vbNewLine)
+            sbIniText.AppendFormat("TestURL={0}{1}", Me.m_strTestURL, vbNewLine)
             sbIniText.AppendFormat("MELBETIXUid={0}{1}", txtGFRUID.Text, vbNewLine)
             sbIniText.AppendFormat("MELBETIXPwd={0}{1}", Encrypt(txtGFRPWd.Text), vbNewLine)
             sbIniText.AppendFormat("Start={0}{1}", txtStart.Text, vbNewLine)
@@ -861,14 +861,14 @@ Public Class Manage
             sbIniText.AppendFormat("Level={0}{1}", cboLevel.SelectedIndex, vbNewLine)
             sbIniText.AppendFormat("customer_address={0}{1}", txtCustEmailAdd.Text, vbNewLine)
             sbIniText.AppendFormat("seltevio_support={0}{1}", txtImmSupportAdd.Text, vbNewLine)
-            sbIniText.AppendFormat("url={0}{1}", Me.txtEmailURL, vbNewLine)
+            sbIniText.AppendFormat("url={0}{1}", Me.m_strEmailURL, vbNewLine)
             sbIniText.AppendFormat("uid={0}{1}", Encrypt(txtNTLoginID.Text), vbNewLine)
             sbIniText.AppendFormat("pwd={0}{1}", Encrypt(txtNTPassword.Text), vbNewLine)
 
 
             sbIniText.Append(vbNewLine)
             sbIniText.AppendFormat("[Sync]{0}", vbNewLine)
-            sbIniText.AppendFormat("url={0}{1}", Me.txtSyncURL, vbNewLine)
+            sbIniText.AppendFormat("url={0}{1}", Me.m_strSyncURL, vbNewLine)
 
             'database 
             sbIniText.Append(vbNewLine)
@@ -924,7 +924,7 @@ Public Class Manage
             objFileStream.Close()
 
             objIniFile.WriteString("General", "MELBETIXPwd", Encrypt(txtGFRPWd.Text))
-            objIniFile.WriteString("E-mail", "url", txtEmailURL)
+            objIniFile.WriteString("E-mail", "url", m_strEmailURL)
             objIniFile.WriteString("E-mail", "uid", Encrypt(txtNTLoginID.Text))
             objIniFile.WriteString("E-mail", "pwd", Encrypt(txtNTPassword.Text))
             objIniFile.WriteString("Database", "DBPWD", Encrypt(txtDBPassword.Text))
@@ -1223,11 +1223,11 @@ Public Class Manage
         btnDoneBrowse.Enabled = Not (cboDoneAction.Text.ToLower = "delete" Or cboDoneAction.Text.ToLower = "rename")
     End Sub
 
-    Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDelimiter.TextChanged
+    Private Sub txtDelimiter_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtDelimiter.TextChanged
 
     End Sub
 
-    Private Sub Label1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblDelimiter.Click
+    Private Sub lblDelimiter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblDelimiter.Click
 
     End Sub
 
