@@ -636,8 +636,7 @@ Partial Public Class DirInfo
             sb = New System.Text.StringBuilder
             sb.Append("strMELBETIXDrawerID = " + Chr(34) + m_strDrawerID + Chr(34) + vbCrLf)
             sb.Append("strDelimiter = " + Chr(34) + m_strDelimiter + Chr(34) + vbCrLf)
-            ' Matches FILEPREFIX_ERROR; keep both the same if the prefix changes.
-            sb.Append("strErrorName = ""ERR_""" + vbCrLf)
+            sb.Append("strErrorName = " + Chr(34) + FILEPREFIX_ERROR + Chr(34) + vbCrLf)
             sb.Append("strDSN = " + Chr(34) + m_strDSN + Chr(34) + vbCrLf)
             sb.Append("strDBUser = " + Chr(34) + m_strDBUserName + Chr(34) + vbCrLf)
             sb.Append("strDBPWD = " + Chr(34) + m_strDBPassword + Chr(34) + vbCrLf)

@@ -1148,12 +1148,11 @@ Partial Public Class FileImport
 
         Try
             ' The protocol set below is process-wide and is reapplied on every call, so it also
-            ' governs other connections in this process. The numeric cast is used because .NET 4.0
-            ' has no named enum member for this protocol.
+            ' governs other connections in this process.
             LogToFile("SendHTTPRequest")
             'create the request 
             'TLS 1.2
-            System.Net.ServicePointManager.SecurityProtocol = CType(3072, SecurityProtocolType)
+            System.Net.ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
             objWebRequest = CType(System.Net.WebRequest.Create(strURL), System.Net.HttpWebRequest)
 

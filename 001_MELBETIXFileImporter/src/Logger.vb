@@ -35,26 +35,25 @@ Partial Public Class Logger
         ' Returns False when anything fails, because the catch block swallows the exception
         ' and the result keeps its default.
         Dim objLog As New EventLog
-        Dim strLogSource As String
+        Dim strLogName As String
 
 
         Try
             ' The event source is named after the AppDomain, and the log is named "<that name>
             ' Log".
-            Dim strServiceName As String = AppDomain.CurrentDomain.FriendlyName
-            Dim strSource As String = String.Copy(strServiceName)
+            Dim strSource As String = AppDomain.CurrentDomain.FriendlyName
 
-            strLogSource = strServiceName & " " & "Log"
+            strLogName = strSource & " " & "Log"
 
             ' Creating an event source needs administrative rights; the service account set in
             ' ProjectInstaller is LocalSystem.
             If Not EventLog.SourceExists(strSource) Then
                 'Create Event Source
-                EventLog.CreateEventSource(strSource, strLogSource)
+                EventLog.CreateEventSource(strSource, strLogName)
             End If
 
             ' Insert into Event Log
-            objLog.Source = String.Copy(strSource)
+            objLog.Source = strSource
             EventLog.WriteEntry(strSource, System.DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
             objLog.Close()
             LogEvent = True

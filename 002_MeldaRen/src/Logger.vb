@@ -29,11 +29,9 @@ Public Class Logger
         Try
             Dim strLogName As String
             Dim strSource As String
-            Dim strFriendlyName As String
-            strFriendlyName = AppDomain.CurrentDomain.FriendlyName
-            strSource = String.Copy(strFriendlyName)
+            strSource = AppDomain.CurrentDomain.FriendlyName
 
-            strLogName = String.Concat(strFriendlyName, " ", "Log")
+            strLogName = String.Concat(strSource, " ", "Log")
             ' If registering the source fails, the Catch below swallows the error, so the
             ' message is dropped.
             If Not System.Diagnostics.EventLog.SourceExists(strSource) Then
@@ -42,7 +40,7 @@ Public Class Logger
 
             End If
 
-            objEventLog.Source = String.Copy(strSource)
+            objEventLog.Source = strSource
             System.Diagnostics.EventLog.WriteEntry(strSource, System.DateTime.Now.ToString & vbCrLf & strMessage, EventLogEntryType.Error)
             objEventLog.Close()
             Return True
